@@ -118,35 +118,30 @@ Public MustInherit Class pmRankingBase
     ''' <summary>The current bar's date.</summary>
     Public ReadOnly Property PriceDate As Date
         Get
-            Dim bar As pmExData.exPriceBar = BarsBack(0)
-            Return If(bar Is Nothing, Date.MinValue, bar.PriceDate)
+            Return If(prc Is Nothing OrElse prc.Count = 0, Date.MinValue, prc(0).PriceDate)
         End Get
     End Property
 
-    ' Each price is 0 where that bar is not loaded.
     Public Function PriceClose(Optional ByVal iBarsBack As Integer = 0) As Double
-        Dim bar As pmExData.exPriceBar = BarsBack(iBarsBack)
-        Return If(bar Is Nothing, 0.0, bar.closePrice)
+        Return BarPrice(iBarsBack, Function(bar) bar.closePrice)
     End Function
 
     Public Function PriceOpen(Optional ByVal iBarsBack As Integer = 0) As Double
-        Dim bar As pmExData.exPriceBar = BarsBack(iBarsBack)
-        Return If(bar Is Nothing, 0.0, bar.openPrice)
+        Return BarPrice(iBarsBack, Function(bar) bar.openPrice)
     End Function
 
     Public Function PriceHigh(Optional ByVal iBarsBack As Integer = 0) As Double
-        Dim bar As pmExData.exPriceBar = BarsBack(iBarsBack)
-        Return If(bar Is Nothing, 0.0, bar.highPrice)
+        Return BarPrice(iBarsBack, Function(bar) bar.highPrice)
     End Function
 
     Public Function PriceLow(Optional ByVal iBarsBack As Integer = 0) As Double
-        Dim bar As pmExData.exPriceBar = BarsBack(iBarsBack)
-        Return If(bar Is Nothing, 0.0, bar.lowPrice)
+        Return BarPrice(iBarsBack, Function(bar) bar.lowPrice)
     End Function
 
-    Private Function BarsBack(ByVal iBarsBack As Integer) As pmExData.exPriceBar
-        If prc Is Nothing OrElse iBarsBack < 0 OrElse iBarsBack >= prc.Count Then Return Nothing
-        Return prc(iBarsBack)
+    ''' <summary>The price of the bar iBarsBack bars back, or 0 where that bar is not loaded.</summary>
+    Private Function BarPrice(ByVal iBarsBack As Integer, ByVal price As Func(Of pmExData.exPriceBar, Double)) As Double
+        If prc Is Nothing OrElse iBarsBack < 0 OrElse iBarsBack >= prc.Count Then Return 0.0
+        Return price(prc(iBarsBack))
     End Function
 
     Protected Sub AddParameter(ByVal sParamName As String, ByVal paramType As pmExData.exParamType, ByVal sDescription As String, ByVal sDefault As String)
