@@ -22,7 +22,7 @@ Module Program
             Return 1
         End If
 
-        ' Each symbol's bars, newest first.
+        ' Each symbol's bars, in the file's order.
         Dim bars As New Dictionary(Of String, List(Of pmExData.exPriceBar))
         Try
             For Each line As String In File.ReadAllLines(args(1)).Skip(1).Where(Function(l) l.Trim() <> "")

@@ -27,9 +27,9 @@ Public Class RankingTests
             strategy.LogFileName = sLogFile
             strategy.QALog = True
         End If
-        Dim bars = sCloses.Split(" "c).Select(Function(c, i) New pmExData.exPriceBar With {
-            .PriceDate = New Date(2026, 12, 1).AddDays(-i), .openPrice = CDbl(c), .highPrice = CDbl(c) + 10,
-            .lowPrice = CDbl(c) - 1, .closePrice = CDbl(c)}).ToList()
+        Dim bars = sCloses.Split(" "c).Select(Function(c) Val(c)).Select(Function(c, i) New pmExData.exPriceBar With {
+            .PriceDate = New Date(2026, 12, 1).AddDays(-i), .openPrice = c, .highPrice = c + 10,
+            .lowPrice = c - 1, .closePrice = c}).ToList()
         strategy.LoadInstrument(New pmExData.exInstrument With {.Symbol = "T", .InstrumentID = 1}, bars)
         Return (strategy, strategy.GetRankingValue())
     End Function
