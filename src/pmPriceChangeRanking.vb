@@ -125,7 +125,7 @@ Public Class pmPriceChangeRanking
         Me.AddParameter("Period", pmInterface.pmExData.exParamType.eNumeric, My.Resources.STR_PARAM_DESC_LOOKBACK_PERIOD, "30")
         Me.AddParameter("PriceLimit", pmInterface.pmExData.exParamType.eNumeric, My.Resources.STR_PARAM_DESC_PRICE_LIMIT, "1.50")
         Me.AddParameter("RankHighToLow", pmInterface.pmExData.exParamType.eBoolean, My.Resources.STR_PARAM_DESC_RANK_HIGH_TO_LOW, "True")
-        Me.AddParameter("RankLimit", pmInterface.pmExData.exParamType.eBoolean, My.Resources.STR_PARAM_DESC_RANK_LIMIT, "-1000")
+        Me.AddParameter("RankLimit", pmInterface.pmExData.exParamType.eNumeric, My.Resources.STR_PARAM_DESC_RANK_LIMIT, "-1000")
     End Sub
 
     Public Overrides ReadOnly Property TraceValues() As pmInterface.pmExData.exTraceValue()

@@ -162,11 +162,11 @@ Public Class pmRSILowRank
         RankHighToLow = False
 
         ' RSI Period - Lookback period of the RSI. Can be changed in preferences.
-        AddParameter("Period", exParamType.numeric, My.Resources.STR_PARAM_DESC_LOOKBACK_PERIOD, "14")
+        AddParameter("Period", exParamType.eNumeric, My.Resources.STR_PARAM_DESC_LOOKBACK_PERIOD, "14")
         ' MaxRSI - Maximum value allowed to trade a security. Can be changed in preferences.
-        AddParameter("MaxRSI", exParamType.numeric, My.Resources.STR_PARAM_DESC_MAX_RSI, "30")
+        AddParameter("MaxRSI", exParamType.eNumeric, My.Resources.STR_PARAM_DESC_MAX_RSI, "30")
         ' PriceLimit - Minimum close price necessary to enable trading on a security. 
-        AddParameter("PriceLimit", exParamType.numeric, My.Resources.STR_PARAM_DESC_PRICE_LIMIT, "1.50")
+        AddParameter("PriceLimit", exParamType.eNumeric, My.Resources.STR_PARAM_DESC_PRICE_LIMIT, "1.50")
     End Sub
 
     ' ========================================================================

@@ -112,6 +112,7 @@ Public Class RankingTests
     <InlineData("pmPriceChangeRanking", "Period=3 RankHighToLow=False RankLimit=1", 3.0)>
     Public Sub RankLimitDisablesTradingButKeepsTheValue(ByVal sName As String, ByVal sSettings As String, ByVal dExpected As Double)
         Check(sName, "12 11 10 9", sSettings, dExpected, False)
+        Assert.Equal(pmExData.exParamType.eNumeric, Create(sName).Parameters.First(Function(p) p.Name = "RankLimit").ParamType)
     End Sub
 
     ' The RSI of these closes is 75, and the RSI trace keeps it when the symbol is blocked.

@@ -10,7 +10,6 @@ Public Class pmExData
         eNumeric
         eString
         eBoolean
-        numeric
     End Enum
 
     ''' <summary>One description and value pair that a strategy shows for the current instrument.</summary>
